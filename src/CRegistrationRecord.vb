@@ -167,7 +167,7 @@ Friend NotInheritable Class CRegistrationRecord
         End Get
     End Property
 
-    Friend ReadOnly Property serialNumber() As String
+    Friend ReadOnly Property serialNumber() As String Implements IRegistrationRecord.serialNumber
         Get
             Return m_serial
         End Get
@@ -181,7 +181,7 @@ Friend NotInheritable Class CRegistrationRecord
     End Property
 
 
-    Friend Property graceExpiry() As DateTime
+    Friend Property graceExpiry() As DateTime Implements IRegistrationRecord.graceExpiry
         Get
             Return m_graceExpiry
         End Get
@@ -194,7 +194,7 @@ Friend NotInheritable Class CRegistrationRecord
         End Set
     End Property
 
-    Friend ReadOnly Property graceDays() As UInteger
+    Friend ReadOnly Property graceDays() As UInteger Implements IRegistrationRecord.graceDays
         Get
             Return CUInt(Math.Max( _
                 0L, _
@@ -211,13 +211,13 @@ Friend NotInheritable Class CRegistrationRecord
         End Set
     End Property
 
-    Friend ReadOnly Property isRegistered() As Boolean
+    Friend ReadOnly Property isRegistered() As Boolean Implements IRegistrationRecord.isRegistered
         Get
             Return (m_expiry > s_todayInvariant)
         End Get
     End Property
 
-    Friend ReadOnly Property isEULAAccepted() As Boolean
+    Friend ReadOnly Property isEULAAccepted() As Boolean Implements IRegistrationRecord.isEULAAccepted
         Get
             Dim bRet As Boolean = False
 
@@ -227,7 +227,7 @@ Friend NotInheritable Class CRegistrationRecord
         End Get
     End Property
 
-    Friend ReadOnly Property updateAllowedToRun() As Boolean
+    Friend ReadOnly Property updateAllowedToRun() As Boolean Implements IRegistrationRecord.updateAllowedToRun
         Get
             Dim bRet As Boolean = False
 
@@ -269,7 +269,7 @@ Friend NotInheritable Class CRegistrationRecord
         End Set
     End Property
 
-    Friend Property registrationExpiryDate() As DateTime
+    Friend Property registrationExpiryDate() As DateTime Implements IRegistrationRecord.registrationExpiryDate
         Set(ByVal Value As DateTime)
             If (Value <> m_expiry) Then
                 Call logInfo("CRegistrationRecord::graceExpiry updated registration expiry date needs to be saved")
@@ -294,13 +294,13 @@ Friend NotInheritable Class CRegistrationRecord
         End Get
     End Property
 
-    Friend ReadOnly Property isCorrupt() As Boolean
+    Friend ReadOnly Property isCorrupt() As Boolean Implements IRegistrationRecord.isCorrupt
         Get
             Return (m_corruptCode <> RSRWin_Text_Corrupt_START)
         End Get
     End Property
 
-    Friend ReadOnly Property corruptCode() As textCodes.RSRWin_textCode
+    Friend ReadOnly Property corruptCode() As textCodes.RSRWin_textCode Implements IRegistrationRecord.corruptCode
         Get
             Return m_corruptCode
         End Get

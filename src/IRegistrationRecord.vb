@@ -23,4 +23,22 @@ Interface IRegistrationRecord
 
 	Function checkNbLaunchReached() As Boolean
 
+	ReadOnly Property isCorrupt() As Boolean
+
+	ReadOnly Property corruptCode() As textCodes.RSRWin_textCode
+
+	ReadOnly Property isRegistered() As Boolean
+
+	ReadOnly Property isEULAAccepted() As Boolean
+
+	Property registrationExpiryDate() As DateTime
+
+	Property graceExpiry() As DateTime
+
+	ReadOnly Property graceDays() As UInteger
+
+	ReadOnly Property serialNumber() As String
+
+	ReadOnly Property updateAllowedToRun() As Boolean
+
 End Interface

@@ -61,7 +61,7 @@ Module textCodes '#MOD_INFO# [RSR] textCodes
                 ' The value must be a trigram registered in CTextBase, such as "FR". Any other
                 ' value makes setCurrentLanguage return False and leaves no language selected.
                 languageTrigram = rkClip.GetValue("langue").ToString()
-            Catch ex As FormatException
+            Catch ex As Exception
                 ' Execution continues with French; the failure is only logged.
                 logError("getTextBase impossible to get the language. Use default FR.")
 
@@ -128,7 +128,7 @@ Module textCodes '#MOD_INFO# [RSR] textCodes
     ''' </summary>
     ''' <returns>The path of the texts folder, Nothing if none was found</returns>
     ''' <remarks></remarks>
-    Private Function getTextsDirectory() As String '#MTH_INFO# String getTextsDirectory
+    Friend Function getTextsDirectory() As String '#MTH_INFO# String getTextsDirectory
         Dim result As String = Nothing
         Dim assemblyDir As String = getAssemblyDir()
         Dim ideDir As String = assemblyDir & s_TextsDirIDERelative
@@ -334,6 +334,7 @@ Module textCodes '#MOD_INFO# [RSR] textCodes
         RSRWin_Text_RegSite_ServerProvidedInfo
         RSRWin_Text_RegSite_RetryLater
         RSRWin_Text_RegSite_BadKey
+        RSRWin_Text_NUMBER
     End Enum
 
 #End Region

@@ -25,12 +25,12 @@ Friend Class FrmHelpDesk
 
 #Region "translations"
   Private Sub translate()
-    Me.Text = textCodes.getText(textCodes.MelviNex_textCode.MelviNex_Text_Main_Caption)
-    Me.lblTypeCodeHere.Text = textCodes.getText(textCodes.MelviNex_textCode.MelviNex_Text_Helpdesk_InputUnlockCode)
-    Me.lblSerialNumber.Text = textCodes.getText(textCodes.MelviNex_textCode.MelviNex_Text_Helpdesk_SerialNumber)
-    Me.btnCancelHelpDesk.Text = textCodes.getText(textCodes.MelviNex_textCode.MelviNex_Text_CancelButtonTitle)
-    Me.btnValidateCode.Text = textCodes.getText(textCodes.MelviNex_textCode.MelviNex_Text_Helpdesk_Validate)
-    Me.lblAuthenticationCode.Text = textCodes.getText(textCodes.MelviNex_textCode.MelviNex_Text_Helpdesk_AuthenticationCode)
+    Me.Text = textCodes.getText(textCodes.RSRWin_textCode.RSRWin_Text_Main_Caption)
+    Me.lblTypeCodeHere.Text = textCodes.getText(textCodes.RSRWin_textCode.RSRWin_Text_Helpdesk_InputUnlockCode)
+    Me.lblSerialNumber.Text = textCodes.getText(textCodes.RSRWin_textCode.RSRWin_Text_Helpdesk_SerialNumber)
+    Me.btnCancelHelpDesk.Text = textCodes.getText(textCodes.RSRWin_textCode.RSRWin_Text_CancelButtonTitle)
+    Me.btnValidateCode.Text = textCodes.getText(textCodes.RSRWin_textCode.RSRWin_Text_Helpdesk_Validate)
+    Me.lblAuthenticationCode.Text = textCodes.getText(textCodes.RSRWin_textCode.RSRWin_Text_Helpdesk_AuthenticationCode)
   End Sub
 #End Region
 
@@ -77,15 +77,15 @@ Friend Class FrmHelpDesk
     'change messages
     Select Case Me.m_serviceReasonCode
       Case serviceReasonCode.HelpDesk_NoToken
-        Me.lblCallHelpDeskInstructions.Text = textCodes.getText(textCodes.MelviNex_textCode.MelviNex_Text_Helpdesk_CallHelpDesk_PhoneRegistration) & vbCrLf & vbCrLf & _
-          textCodes.getText(textCodes.MelviNex_textCode.MelviNex_Text_Helpdesk_ProvideLastDVDLetter)
+        Me.lblCallHelpDeskInstructions.Text = textCodes.getText(textCodes.RSRWin_textCode.RSRWin_Text_Helpdesk_CallHelpDesk_PhoneRegistration) & vbCrLf & vbCrLf & _
+          textCodes.getText(textCodes.RSRWin_textCode.RSRWin_Text_Helpdesk_ProvideLastDVDLetter)
         ' Without a token there is no server text to show, so the reason label is blank.
         Me.lblCallHelpDeskReason.Text = Nothing
       Case serviceReasonCode.HelpDesk_ServerRequest
-        Me.lblCallHelpDeskInstructions.Text = textCodes.getText(textCodes.MelviNex_textCode.MelviNex_Text_RegSite_CallHelpLine) & vbCrLf & vbCrLf & _
-          textCodes.getText(textCodes.MelviNex_textCode.MelviNex_Text_Helpdesk_ProvideInvoice)
+        Me.lblCallHelpDeskInstructions.Text = textCodes.getText(textCodes.RSRWin_textCode.RSRWin_Text_RegSite_CallHelpLine) & vbCrLf & vbCrLf & _
+          textCodes.getText(textCodes.RSRWin_textCode.RSRWin_Text_Helpdesk_ProvideInvoice)
         ' The text supplied by the server is shown after the explanation.
-        Me.lblCallHelpDeskReason.Text = textCodes.getText(textCodes.MelviNex_textCode.MelviNex_Text_RegSite_ServerProvidedInfo) & vbCrLf & vbCrLf & Me.m_userInfo
+        Me.lblCallHelpDeskReason.Text = textCodes.getText(textCodes.RSRWin_textCode.RSRWin_Text_RegSite_ServerProvidedInfo) & vbCrLf & vbCrLf & Me.m_userInfo
 
     End Select
 
@@ -124,11 +124,11 @@ Friend Class FrmHelpDesk
         Me.DialogResult = DialogResult.OK
       Else
         'unknown code
-        msgBoxWithLog(textCodes.MelviNex_textCode.MelviNex_Text_Helpdesk_BadUnlockCode, Nothing, MsgBoxStyle.Exclamation)
+        msgBoxWithLog(textCodes.RSRWin_textCode.RSRWin_Text_Helpdesk_BadUnlockCode, Nothing, MsgBoxStyle.Exclamation)
       End If
     Else
       'unknown code
-      msgBoxWithLog(textCodes.MelviNex_textCode.MelviNex_Text_Helpdesk_BadUnlockCode, Nothing, MsgBoxStyle.Exclamation)
+      msgBoxWithLog(textCodes.RSRWin_textCode.RSRWin_Text_Helpdesk_BadUnlockCode, Nothing, MsgBoxStyle.Exclamation)
     End If
   End Sub
 

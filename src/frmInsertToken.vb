@@ -11,9 +11,9 @@ Friend Class frmInsertToken
 #Region "Private Methods"
 
     Private Sub translate()
-        Me.Text = textCodes.getText(textCodes.MelviNex_textCode.MelviNex_Text_Main_Caption)
-        lblInsertToken.Text = textCodes.getText(textCodes.MelviNex_textCode.MelviNex_Text_Token_InsertToken)
-        btnCancel.Text = textCodes.getText(textCodes.MelviNex_textCode.MelviNex_Text_CancelButtonTitle)
+        Me.Text = textCodes.getText(textCodes.RSRWin_textCode.RSRWin_Text_Main_Caption)
+        lblInsertToken.Text = textCodes.getText(textCodes.RSRWin_textCode.RSRWin_Text_Token_InsertToken)
+        btnCancel.Text = textCodes.getText(textCodes.RSRWin_textCode.RSRWin_Text_CancelButtonTitle)
 
     End Sub
 

@@ -87,7 +87,7 @@ Friend Class frmRegSiteBrowser_V2
     Private Sub frmRegSiteBrowser_V2_Shown(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Shown
 
         'translate windows text
-        Me.Text = textCodes.getText(textCodes.MelviNex_textCode.MelviNex_Text_Main_Caption)
+        Me.Text = textCodes.getText(textCodes.RSRWin_textCode.RSRWin_Text_Main_Caption)
 
         ' Set before communication starts and cleared again in FormClosed.
         System.Windows.Forms.Application.UseWaitCursor = True
@@ -97,7 +97,7 @@ Friend Class frmRegSiteBrowser_V2
 
     End Sub
 
-    Private Sub WithEvents_DocumentCompleted(ByVal sender As Object, ByVal e As System.Windows.Forms.WebBrowserDocumentCompletedEventArgs)
+    Private Sub WithEvents_DocumentCompleted(ByVal sender As Object, ByVal e As System.Windows.Forms.WebBrowserDocumentCompletedEventArgs) Handles WebBrowser_Regsite.DocumentCompleted
         'note: the browsercontrol Readystate is not used just for the determination ... the page will be completly loaded
         System.Windows.Forms.Application.UseWaitCursor = False
 

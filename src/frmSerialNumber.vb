@@ -16,9 +16,9 @@ Friend Class frmSerialNumber
 
     'translate form title, labels and buttons
     Private Sub translate()
-        Me.Text = textCodes.getText(textCodes.MelviNex_textCode.MelviNex_Text_Main_Caption)
-        lblSerialNumberReading.Text = textCodes.getText(textCodes.MelviNex_textCode.MelviNex_Text_Main_ProcessingApplication)
-        btnCancel.Text = textCodes.getText(textCodes.MelviNex_textCode.MelviNex_Text_CancelButtonTitle)
+        Me.Text = textCodes.getText(textCodes.RSRWin_textCode.RSRWin_Text_Main_Caption)
+        lblSerialNumberReading.Text = textCodes.getText(textCodes.RSRWin_textCode.RSRWin_Text_Main_ProcessingApplication)
+        btnCancel.Text = textCodes.getText(textCodes.RSRWin_textCode.RSRWin_Text_CancelButtonTitle)
     End Sub
 
     Friend Sub New()
@@ -81,7 +81,7 @@ Friend Class frmSerialNumber
 
 
     'get the changes values from the serial number detection loop
-    Public Function updateSerialNumber(ByVal SerialNumber As String, ByVal Manufacturer As String) As Boolean
+    Public Function updateSerialNumber(ByRef SerialNumber As String, ByRef Manufacturer As String) As Boolean
 
         ' Loop values are read only after a successful read.
         If Me.m_bSerialNumber = True Then

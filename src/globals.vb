@@ -96,6 +96,7 @@ Module globals
             Exit Sub
         End If
 
+        configureExceptionHandling()
         initGlobals(True)
         
         ' When set, stop before any form is opened.
