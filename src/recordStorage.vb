@@ -25,15 +25,20 @@ Module recordStorage
     End Function
 
     ''' <summary>
-    ''' Nothing when there is no copy.
+    ''' The copy, Nothing on a first start (no copy and no record file). A record file whose copy
+    ''' is gone is given back as its own text, which is indented and so never equals the copy.
     ''' </summary>
     Friend Function fileRead() As String
+        Dim copy As String = Nothing
         Using key As RegistryKey = Registry.LocalMachine.OpenSubKey(s_copyKey)
-            If (key Is Nothing) Then
-                Return Nothing
+            If (key IsNot Nothing) Then
+                copy = key.GetValue(s_copyValue)
             End If
-            Return key.GetValue(s_copyValue)
         End Using
+        If (copy Is Nothing) And fileExists(s_configFilePath) Then
+            copy = File.ReadAllText(s_configFilePath)
+        End If
+        Return copy
     End Function
 
     ''' <summary>

@@ -1,13 +1,14 @@
 #!/bin/bash
-# Stand-in for the security token: inserting it puts a certificate with its private key, valid
-# from now for DAYS days (365 by default), into the user's personal store (X509Store My).
+# Stand-in for the security token: inserting it puts a certificate with its private key into the
+# user's personal store (X509Store My), valid from yesterday to DAYS days from now (365 by
+# default; a negative number gives one that has expired).
 # Usage: token-insert.sh [DAYS]
 set -e
+days="${1:-365}"
 dir="${TOKEN_DIR:-/tmp/registration-token}"
 mkdir -p "$dir"
-openssl req -x509 -newkey rsa:2048 -nodes -days "${1:-365}" -subj "/CN=Jalberex token" \
-  -keyout "$dir/token.key" -out "$dir/token.crt" 2>/dev/null
-openssl pkcs12 -export -in "$dir/token.crt" -inkey "$dir/token.key" -out "$dir/token.pfx" -passout pass:token \
-  -keypbe PBE-SHA1-3DES -certpbe PBE-SHA1-3DES -macalg sha1
+from=$(( days < 0 ? days - 1 : -1 ))
+makecert -r -n "CN=Jalberex token" -b "$(date -d "$from days" +%m/%d/%Y)" -e "$(date -d "$days days" +%m/%d/%Y)" \
+  -p12 "$dir/token.pfx" token >/dev/null
 certmgr -add -c -p token My "$dir/token.pfx" >/dev/null
 echo "token inserted"

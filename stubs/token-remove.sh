@@ -1,8 +1,6 @@
 #!/bin/bash
-# Stand-in for the security token: removing it takes its certificate out of the user's store.
-dir="${TOKEN_DIR:-/tmp/registration-token}"
-[ -f "$dir/token.crt" ] || exit 0
-hash=$(openssl x509 -in "$dir/token.crt" -noout -fingerprint -sha1 | sed 's/.*=//; s/://g')
-certmgr -del -c My "$hash" >/dev/null
-rm -f "$dir"/token.*
+# Stand-in for the security token: removing it takes every certificate it put into the user's
+# personal store out again.
+certmgr -list -c My | grep -A3 "Subject Name:  CN=Jalberex token" | sed -n 's/.*Unique Hash: *//p' |
+  while read -r hash; do certmgr -del -c My "$hash" >/dev/null; done
 echo "token removed"
