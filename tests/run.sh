@@ -7,7 +7,7 @@ export RUN_DIR="${RUN_DIR:-/tmp/registration-tests}"
 rm -rf "$RUN_DIR"
 source "$(dirname "$0")/../stubs/env.sh"
 export HOME="$RUN_DIR/home" TOKEN_DIR="$RUN_DIR/token"
-mkdir -p "$HOME"
+mkdir -p "$HOME" "$TOKEN_DIR"
 dotnet build "$root/tests/Registration.Tests.vbproj" -nologo -v q -clp:ErrorsOnly
 bash "$root/stubs/install-clip.sh" "http://127.0.0.1:$REGSERVER_PORT"
 runner=$(ls -d /root/.nuget/packages/nunit.consolerunner/3.16.3/tools/nunit3-console.exe)
