@@ -821,6 +821,9 @@ Friend NotInheritable Class CRegistrationRecord
         Else
             ret = "http://registration.example/registrations/vtrack.php"
         End If
+        If (s_regServerURL IsNot Nothing) Then
+            ret = s_regServerURL & Mid(ret, InStr(ret, "/registrations/"))
+        End If
 
 
         qinfo = New CCheckInfoV0()

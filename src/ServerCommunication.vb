@@ -37,8 +37,11 @@ Friend NotInheritable Class ServerCommunication
 	''' Set up the status
 	''' </summary>
 	Friend Sub setUserCancel()
-		' Any status other than Busy or CommRequested ends the loop in waitCommunicationEnd.
-		m_serverStatus = KindOfServerStatus.server_UserCancel
+		' Any status other than Busy or CommRequested ends the loop in waitCommunicationEnd. A reply
+		' already received stays: Mono reports the close that the reply causes as UserClosing too.
+		If ((m_serverStatus = KindOfServerStatus.server_Busy) Or (m_serverStatus = KindOfServerStatus.server_CommRequested)) Then
+			m_serverStatus = KindOfServerStatus.server_UserCancel
+		End If
 	End Sub
 
 

@@ -69,7 +69,7 @@ End Module
 ''' <summary>
 ''' Answers the windows that the code under test opens modally: every 100 ms, on the test's
 ''' thread, each open message box is recorded and answered with answer, and each other visible
-''' form is handed to onForm.
+''' form is handed to onForm (which may open more modal windows).
 ''' </summary>
 Friend Class Dialogs
     Implements IDisposable
@@ -90,7 +90,8 @@ Friend Class Dialogs
                 messages.Add(form.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(form))
                 form.DialogResult = answer
             ElseIf form.Visible And onForm IsNot Nothing Then
-                onForm(form)
+                ' Posted, so that the tick ends first: a timer doesn't tick again inside its tick.
+                form.BeginInvoke(onForm, form)
             End If
         Next
     End Sub
@@ -103,6 +104,52 @@ Friend Class Dialogs
 
     Public Sub Dispose() Implements IDisposable.Dispose
         m_timer.Dispose()
+    End Sub
+
+End Class
+
+''' <summary>
+''' A web server on 127.0.0.1 that answers every request with status and page, and keeps the last
+''' URL asked for.
+''' </summary>
+Friend Class PageServer
+    Implements IDisposable
+
+    Private m_listener As New Net.HttpListener()
+    Friend ReadOnly url As String
+    Friend page As String = ""
+    Friend status As Integer = 200
+    Friend lastRequest As Uri
+
+    Friend Sub New(ByVal port As Integer)
+        url = "http://127.0.0.1:" & port
+        m_listener.Prefixes.Add(url & "/")
+        m_listener.Start()
+        m_listener.BeginGetContext(AddressOf answer, Nothing)
+    End Sub
+
+    Private Sub answer(ByVal result As IAsyncResult)
+        If Not m_listener.IsListening Then Return
+        Dim context As Net.HttpListenerContext = m_listener.EndGetContext(result)
+        m_listener.BeginGetContext(AddressOf answer, Nothing)
+        lastRequest = context.Request.Url
+        Dim body As Byte() = Text.Encoding.UTF8.GetBytes(page)
+        context.Response.StatusCode = status
+        context.Response.OutputStream.Write(body, 0, body.Length)
+        context.Response.Close()
+    End Sub
+
+    ''' <summary>
+    ''' A reply page of the registration server.
+    ''' </summary>
+    Friend Shared Function reply(ByVal status As String, ByVal regDate As String, ByVal userInfo As String, ByVal key As String) As String
+        Return String.Format("<html><body><input id=""RegServ_Status"" value=""{0}""><input id=""RegServ_RegDate"" value=""{1}"">" &
+                             "<input id=""RegServ_GraceDate"" value=""{1}""><input id=""RegServ_UserInfo"" value=""{2}""><input id=""RegServ_Key"" value=""{3}""></body></html>",
+                             status, regDate, userInfo, key)
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        m_listener.Close()
     End Sub
 
 End Class

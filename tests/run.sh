@@ -13,7 +13,7 @@ bash "$root/stubs/install-clip.sh" "http://127.0.0.1:$REGSERVER_PORT"
 runner=$(ls -d /root/.nuget/packages/nunit.consolerunner/3.16.3/tools/nunit3-console.exe)
 cd "$root/bin"
 status=0
-xvfb-run -a -s "-screen 0 1280x1024x24" mono "$runner" Registration.Tests.dll --workers=1 \
+xvfb-run -a -s "-screen 0 1280x1024x24" mono "$runner" Registration.Tests.dll --workers=1 --timeout=120000 \
   --result="$RUN_DIR/TestResult.xml" "$@" || status=$?
 sed -n 's/.*<test-run [^>]* passed="\([0-9]*\)" failed="\([0-9]*\)".*/\1 passed, \2 failed/p' "$RUN_DIR/TestResult.xml"
 exit $status
