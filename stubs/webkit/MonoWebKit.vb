@@ -226,7 +226,11 @@ Namespace Mono.WebKit
             If url.StartsWith("about:", StringComparison.OrdinalIgnoreCase) Then
                 m_browser.Start(url, "")
             Else
-                If Not url.Contains("://") Then url = "http://" & url
+                If Path.IsPathRooted(url) Then
+                    url = New Uri(url).AbsoluteUri
+                ElseIf Not url.Contains("://") Then
+                    url = "http://" & url
+                End If
                 m_browser.Start(url, Nothing)
             End If
         End Sub
