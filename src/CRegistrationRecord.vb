@@ -86,6 +86,8 @@ Friend NotInheritable Class CRegistrationRecord
                     dlg = New frmSerialNumber()
                     dlg.ShowDialog()
                     ret = dlg.updateSerialNumber(m_serialCheck, m_manufCheck)
+                    ' The loop's read also set the model.
+                    m_modelCheck = s_model
                 End If
 
                 If Not (ret) Then

@@ -12,12 +12,12 @@ Friend Class UserControlHelplineCode
 
     Friend Sub New()
         MyBase.New()
-        Me.Size = New System.Drawing.Size(c_groups * 85, 32)
+        Me.Size = New System.Drawing.Size(c_groups * 95, 32)
         For i As Integer = 0 To c_groups - 1
             m_names(i) = New Label
             With m_names(i)
                 .Font = New System.Drawing.Font("Verdana", 12.0!)
-                .Location = New System.Drawing.Point(i * 85, 6)
+                .Location = New System.Drawing.Point(i * 95, 6)
                 .Size = New System.Drawing.Size(20, 22)
             End With
             m_boxes(i) = New TextBox
@@ -25,8 +25,8 @@ Friend Class UserControlHelplineCode
                 .Font = New System.Drawing.Font("Consolas", 12.0!)
                 .CharacterCasing = CharacterCasing.Upper
                 .MaxLength = c_groupSize
-                .Location = New System.Drawing.Point(i * 85 + 20, 2)
-                .Size = New System.Drawing.Size(62, 28)
+                .Location = New System.Drawing.Point(i * 95 + 20, 2)
+                .Size = New System.Drawing.Size(72, 28)
             End With
             Me.Controls.Add(m_names(i))
             Me.Controls.Add(m_boxes(i))

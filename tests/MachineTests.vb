@@ -24,7 +24,7 @@ Public Class MachineTests
     <Test>
     Public Sub TheWaitDialogHandsTheValuesReadLaterToTheRecord()
         Dim record As CRegistrationRecord = freshRecord()
-        setMachine(Nothing)
+        setMachine(Nothing, Nothing, Nothing)
         Dim shown As String = Nothing
         Using New Dialogs(Sub(form)
                               If TypeOf form Is frmSerialNumber And shown Is Nothing Then
