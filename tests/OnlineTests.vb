@@ -50,7 +50,15 @@ Public Class OnlineTests
                                            If registerPressed Then startup.btnContinue.PerformClick() Else startup.btnRegisterNow.PerformClick()
                                            registerPressed = True
                                        End Sub)
-                Threading.Thread.Sleep(500)
+                Assert.IsTrue(pumpUntil(Function()
+                                            Try
+                                                Using New Net.Sockets.TcpClient("127.0.0.1", CInt(Environment.GetEnvironmentVariable("REGSERVER_PORT")))
+                                                End Using
+                                                Return True
+                                            Catch ex As Net.Sockets.SocketException
+                                                Return False
+                                            End Try
+                                        End Function), "server started")
                 Call New frmStartup_V2().ShowDialog()
                 StringAssert.Contains("contactez votre administrateur", boxes.allMessages)
                 StringAssert.Contains("Registration refused for PC 'SN0001234' (Example Computers), IPN 'IPN-0001'", boxes.allMessages)
