@@ -79,11 +79,12 @@ Friend Module LogManagement
     End Sub
 
     Friend Sub logException(ByVal ex As Exception, ByVal context As String, ByVal ParamArray args() As Object)
-        logError(getExceptionLog(ex, context, args))
+        ' The text is already formatted: it goes in as an argument, so braces in it are kept.
+        logError("{0}", getExceptionLog(ex, context, args))
     End Sub
 
     Friend Sub logCriticalException(ByVal ex As Exception, ByVal context As String, ByVal ParamArray args() As Object)
-        log(kindOfLogEntry.Log_CriticalError, getExceptionLog(ex, context, args))
+        log(kindOfLogEntry.Log_CriticalError, "{0}", getExceptionLog(ex, context, args))
     End Sub
 
 

@@ -57,10 +57,11 @@ Module textCodes '#MOD_INFO# [RSR] textCodes
 
             ' check if any in the registry
             Try
-                Dim rkClip As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\OBBEMEX SA\CLIP\4.00")
-                ' The value must be a trigram registered in CTextBase, such as "FR". Any other
-                ' value makes setCurrentLanguage return False and leaves no language selected.
-                languageTrigram = rkClip.GetValue("langue").ToString()
+                Using rkClip As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\OBBEMEX SA\CLIP\4.00")
+                    ' The value must be a trigram registered in CTextBase, such as "FR". Any other
+                    ' value makes setCurrentLanguage return False and leaves no language selected.
+                    languageTrigram = rkClip.GetValue("langue").ToString()
+                End Using
             Catch ex As Exception
                 ' Execution continues with French; the failure is only logged.
                 logError("getTextBase impossible to get the language. Use default FR.")
@@ -579,6 +580,8 @@ Class CTextBase
         addDefText(textCodes.RSRWin_textCode.RSRWin_Text_Helpdesk_ProvideInvoice, "RSRWin_Text_Helpdesk_ProvideInvoice", "Veuillez vous munir de l'enveloppe d'envoi du dernier DVD CLIP et de votre facture RENTADEX et appeler la HelpLine.") '#FR# 
 
         addDefText(textCodes.RSRWin_textCode.RSRWin_Text_Helpdesk_SerialNumber, "RSRWin_Text_Helpdesk_SerialNumber", "Numéro de série de votre CLIP") '#FR#
+
+        addDefText(textCodes.RSRWin_textCode.RSRWin_Text_Helpdesk_ServiceReasonCode, "RSRWin_Text_Helpdesk_ServiceReasonCode", "Motif de l'appel") '#FR#
 
         addDefText(textCodes.RSRWin_textCode.RSRWin_Text_Helpdesk_AuthenticationCode, "RSRWin_Text_Helpdesk_AuthenticationCode", "Code de sécurité") '#FR#
 

@@ -7,9 +7,11 @@ Friend Class ThreadExceptionHandler
     ' Logs the UI thread exceptions.
     'NOTE attention ne jamais afficher de message qui depend du localize: crash dans le crash
     Public Sub OnThreadException(ByVal Sender As Object, ByVal e As System.Threading.ThreadExceptionEventArgs)
-        ' UI-thread exceptions are only written to debugger output. Handling this event stops the
-        ' default Windows Forms error dialog and lets the application continue.
+        ' UI-thread exceptions are logged and shown in a fixed English box. Handling this event
+        ' stops the default Windows Forms error dialog and lets the application continue.
         System.Diagnostics.Debugger.Log(1, "ERR", "ThreadExceptionHandler::OnThreadException '" & e.Exception.Message & "'")
+        LogManagement.logCriticalException(e.Exception, "ThreadExceptionHandler::OnThreadException")
+        MsgBox("Critical Exception detected" & vbCrLf & "'" & e.Exception.Message & "'", MsgBoxStyle.Critical)
     End Sub
 
     ''' <summary>Handles the case where  errors in exceptionnal handling... = crash 

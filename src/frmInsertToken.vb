@@ -74,6 +74,12 @@ Friend Class frmInsertToken
         Me.DialogResult = System.Windows.Forms.DialogResult.Cancel
     End Sub
 
+    'Form Closed event handler: Cancel and the title bar's close box end the dialog too
+    Private Sub frmInsertToken_FormClosed(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
+        ' No further ticks or TokenFound events once the dialog has ended.
+        m_tokenDetectLoop.timerEnabled = False
+    End Sub
+
 #End Region
 
 End Class

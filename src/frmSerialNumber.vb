@@ -79,6 +79,11 @@ Friend Class frmSerialNumber
 
     End Sub
 
+    'Form Closed event handler: the title bar's close box ends the dialog too
+    Private Sub frmSerialNumber_FormClosed(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
+        m_serialNumberLoop.timerEnabled = False
+    End Sub
+
 
     'get the changes values from the serial number detection loop
     Public Function updateSerialNumber(ByRef SerialNumber As String, ByRef Manufacturer As String) As Boolean

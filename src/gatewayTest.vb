@@ -55,7 +55,7 @@ Friend Module gatewayTest
                                                 ' Leaving here still disposes every enclosing log
                                                 ' block, so the END lines and the indentation stay
                                                 ' balanced.
-                                                Exit Function
+                                                Return GatewayConfigured
                                             End If
 
                                         Next

@@ -24,8 +24,9 @@ Module globals
         ' cached value is returned.
         If "" = s_assemblyDir Then
 
-            ' CodeBase is a file URI, so it is turned into a path and its parent folder taken.
-            Dim uriPath As String = New System.Uri(System.Reflection.Assembly.GetExecutingAssembly.CodeBase).AbsolutePath
+            ' CodeBase is a file URI, so it is turned into a path (escapes such as %20 undone) and
+            ' its parent folder taken.
+            Dim uriPath As String = New System.Uri(System.Reflection.Assembly.GetExecutingAssembly.CodeBase).LocalPath
             Dim appDir As New System.IO.DirectoryInfo(uriPath)
             s_assemblyDir = appDir.Parent.FullName
         End If
@@ -79,7 +80,7 @@ Module globals
     ''' A process without the administrator role relaunches itself with the runas verb and waits for
     ''' that copy to exit. Under UAC an unelevated admin also fails the role check. The elevated
     ''' copy passes it, so main runs fully only there. Declining the elevation prompt makes Start
-    ''' throw.
+    ''' throw: that is logged and this copy ends.
     ''' </summary>
     <STAThread()> _
     Friend Sub main()
@@ -90,8 +91,12 @@ Module globals
             Dim proc As New Process
             proc.EnableRaisingEvents = True
             proc.StartInfo = elevator
-            proc.Start()
-            proc.WaitForExit()
+            Try
+                proc.Start()
+                proc.WaitForExit()
+            Catch ex As System.ComponentModel.Win32Exception
+                LogManagement.logException(ex, "main: elevation")
+            End Try
 
             Exit Sub
         End If
@@ -175,6 +180,7 @@ Module globals
         If Not inf.Exists Then
             inf.Create()
         End If
+        Return True
     End Function
 
     Friend Function folderExists(ByVal path As String) As Boolean

@@ -28,10 +28,41 @@ Public Class StartScreenTests
             s_ClipLNG = "GB"
             StringAssert.EndsWith("/Texts/INCIDENT_GB.htm", CLIP_INCIDENT_Tools.getTranslatedFilePath("INCIDENT_*.htm"))
             Assert.IsNull(CLIP_INCIDENT_Tools.getTranslatedFilePath("\NOTHING_*.txt"))
+            Assert.AreEqual("Motif de l'appel", textCodes.getText(RSRWin_Text_Helpdesk_ServiceReasonCode))
         Finally
             s_ClipLNG = "FR"
             File.Delete(english)
         End Try
+    End Sub
+
+    <Test>
+    Public Sub TheProgramFindsItsFolderWhenItsPathHasASpace()
+        Dim folder As String = Path.Combine(Environment.GetEnvironmentVariable("RUN_DIR"), "program files")
+        Directory.CreateDirectory(folder)
+        File.Copy(Path.Combine(getAssemblyDir(), "Registration.exe"), Path.Combine(folder, "Registration.exe"), True)
+        Dim copy As Reflection.Assembly = Reflection.Assembly.LoadFile(Path.Combine(folder, "Registration.exe"))
+        Assert.AreEqual(folder, copy.GetType("Registration.globals").GetMethod("getAssemblyDir", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, Nothing))
+    End Sub
+
+    <Test>
+    Public Sub ErrorsOnTheScreenAreLoggedAndReported()
+        Dim logFile As String = Path.Combine(Environment.GetEnvironmentVariable("ALLUSERSPROFILE"), "RegistrationLog.txt")
+        Assert.IsTrue(globals.ensureFolder(Path.GetDirectoryName(logFile)))
+        globals.configureExceptionHandling()
+        Dim window As New Form()
+        Dim thrown As Boolean = False
+        AddHandler window.Paint, Sub()
+                                     If thrown Then Return
+                                     thrown = True
+                                     Throw New InvalidOperationException("no file C:\{4F2A}\x")
+                                 End Sub
+        Using boxes As New Dialogs(Sub(form) If boxes.messages.Count > 0 Then window.Close())
+            window.ShowDialog()
+            StringAssert.Contains("no file C:\{4F2A}\x", boxes.allMessages)
+        End Using
+        Using reader As New StreamReader(New FileStream(logFile, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
+            StringAssert.Contains("(System.InvalidOperationException) : (no file C:\{4F2A}\x)", reader.ReadToEnd())
+        End Using
     End Sub
 
     <Test>

@@ -41,6 +41,17 @@ Public Class TokenTests
             Assert.AreEqual(DialogResult.OK, New frmInsertToken().ShowDialog())
         End Using
         Assert.GreaterOrEqual(progress, 2)
+
+        For Each ending As Action(Of frmInsertToken) In {Sub(dialog As frmInsertToken) dialog.btnCancel.PerformClick(), Sub(dialog As frmInsertToken) dialog.Close()}
+            removeToken()
+            Dim dialog As New frmInsertToken()
+            Using New Dialogs(Sub(form) ending(form))
+                Assert.AreEqual(DialogResult.Cancel, dialog.ShowDialog())
+            End Using
+            runScript("token-insert.sh")
+            pumpUntil(Function() dialog.DialogResult <> DialogResult.Cancel, 3)
+            Assert.AreEqual(DialogResult.Cancel, dialog.DialogResult)
+        Next
     End Sub
 
 End Class
