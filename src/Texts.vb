@@ -171,8 +171,8 @@ Module textCodes '#MOD_INFO# [RSR] textCodes
             result = False
         Else
             ' Returns as soon as the process is started; it does not wait for the page to be
-            ' closed.
-            Diagnostics.Process.Start(s_IExplore, getEULAPath())
+            ' closed. The path is quoted, as it may hold spaces.
+            Diagnostics.Process.Start(s_IExplore, """" & getEULAPath() & """")
         End If
         ' False only when the licence file does not exist.
         Return result

@@ -36,12 +36,30 @@ Public Class StartScreenTests
     End Sub
 
     <Test>
-    Public Sub TheProgramFindsItsFolderWhenItsPathHasASpace()
+    Public Sub TheProgramAndItsAgreementAreFoundWhenItsPathHasASpace()
         Dim folder As String = Path.Combine(Environment.GetEnvironmentVariable("RUN_DIR"), "program files")
-        Directory.CreateDirectory(folder)
+        Directory.CreateDirectory(Path.Combine(folder, "Texts"))
         File.Copy(Path.Combine(getAssemblyDir(), "Registration.exe"), Path.Combine(folder, "Registration.exe"), True)
+        For Each text As String In Directory.GetFiles(Path.Combine(getAssemblyDir(), "Texts"))
+            File.Copy(text, Path.Combine(folder, "Texts", Path.GetFileName(text)), True)
+        Next
         Dim copy As Reflection.Assembly = Reflection.Assembly.LoadFile(Path.Combine(folder, "Registration.exe"))
-        Assert.AreEqual(folder, copy.GetType("Registration.globals").GetMethod("getAssemblyDir", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, Nothing))
+        Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static
+        Assert.AreEqual(folder, copy.GetType("Registration.globals").GetMethod("getAssemblyDir", flags).Invoke(Nothing, Nothing))
+
+        ' Internet Explorer, as a script that keeps the name of the file it is asked to show.
+        Dim shown As String = Path.Combine(folder, "shown.txt")
+        File.WriteAllText(Path.Combine(folder, "IExplore.exe"), "#!/bin/sh" & vbLf & "printf %s ""$1"" > '" & shown & "'" & vbLf)
+        Process.Start("chmod", "+x '" & Path.Combine(folder, "IExplore.exe") & "'").WaitForExit()
+        Dim searchPath As String = Environment.GetEnvironmentVariable("PATH")
+        Environment.SetEnvironmentVariable("PATH", folder & ":" & searchPath)
+        Try
+            Assert.IsTrue(copy.GetType("Registration.textCodes").GetMethod("launchDisplayUserLicense", flags).Invoke(Nothing, Nothing))
+        Finally
+            Environment.SetEnvironmentVariable("PATH", searchPath)
+        End Try
+        pumpUntil(Function() File.Exists(shown) AndAlso File.ReadAllText(shown) <> "", 5)
+        Assert.AreEqual(Path.Combine(folder, "Texts", "CLIP_License_FR.txt"), File.ReadAllText(shown))
     End Sub
 
     <Test>
