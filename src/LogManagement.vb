@@ -142,7 +142,7 @@ Friend Module LogManagement
             LogManagement.beginLogBlock(m_desc)
         End Sub
 
-        Private Sub Disposing() Implements System.IDisposable.Dispose
+        Private Sub Dispose() Implements System.IDisposable.Dispose
             LogManagement.endLogBlock(m_desc)
         End Sub
     End Class

@@ -172,10 +172,10 @@ Friend NotInheritable Class ServerCommunication
 				Dim status As KindOfServerStatus = CType(status_str, KindOfServerStatus)
 				' A Busy reply sets no status, so the wait goes on until a later page gives a
 				' final status.
-				Dim serverReveivedDocument As Boolean = Not (KindOfServerStatus.server_Busy = status)
+				Dim serverReceivedDocument As Boolean = Not (KindOfServerStatus.server_Busy = status)
 
-				LogManagement.logInfo("server reply available: '{0}'", serverReveivedDocument)
-				If (serverReveivedDocument) Then
+				LogManagement.logInfo("server reply available: '{0}'", serverReceivedDocument)
+				If (serverReceivedDocument) Then
 					Dim regExpiryDate_str As String = getDocumentNodeValue(s_RegServ_RegDate)
 					Dim graceExpiryDate_str As String = getDocumentNodeValue(s_RegServ_GraceDate)
 					Dim userInfo_str As String = getDocumentNodeValue(s_RegServ_UserInfo)

@@ -152,8 +152,8 @@ Friend Class FrmHelpDesk
       WebBrowser_Contact.Document.Write(String.Empty)
       WebBrowser_Contact.DocumentText = newHTML
 
-    Catch exSecurity As Exception
-      logException(exSecurity, "frmHelpDesk::updateHTML")
+    Catch ex As Exception
+      logException(ex, "frmHelpDesk::updateHTML")
     End Try
 
   End Sub

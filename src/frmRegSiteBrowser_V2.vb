@@ -18,7 +18,7 @@ Friend Class frmRegSiteBrowser_V2
         'constructor
         MyBase.New()
 
-        'Set communication obbject
+        'Set communication object
         m_serverComm = serverComm
         ' The browser belongs to the communication object and is taken here so the form can add it
         ' as a child control.
@@ -97,7 +97,7 @@ Friend Class frmRegSiteBrowser_V2
 
     End Sub
 
-    Private Sub WithEvents_DocumentCompleted(ByVal sender As Object, ByVal e As System.Windows.Forms.WebBrowserDocumentCompletedEventArgs) Handles WebBrowser_Regsite.DocumentCompleted
+    Private Sub WebBrowser_Regsite_DocumentCompleted(ByVal sender As Object, ByVal e As System.Windows.Forms.WebBrowserDocumentCompletedEventArgs) Handles WebBrowser_Regsite.DocumentCompleted
         'note: the browsercontrol Readystate is not used just for the determination ... the page will be completly loaded
         System.Windows.Forms.Application.UseWaitCursor = False
 

@@ -43,7 +43,7 @@ Friend Class frmSerialNumber
 #Region "Form Events"
 
     'SerialNumber was read successfully
-    Private Sub m_SerialNumberRead() Handles m_serialNumberLoop.SerialNumberRead
+    Private Sub m_serialNumberLoop_SerialNumberRead() Handles m_serialNumberLoop.SerialNumberRead
         LogManagement.logInfo("Serial Number Loop OK")
 
         ' Set before hiding so a caller checking updateSerialNumber after the dialog returns sees
@@ -57,7 +57,7 @@ Friend Class frmSerialNumber
     End Sub
 
     'SerialNumber was not read succesfully after number of set retries
-    Private Sub m_SerialNumberFailed() Handles m_serialNumberLoop.SerialNumberReadFailed
+    Private Sub m_serialNumberLoop_SerialNumberReadFailed() Handles m_serialNumberLoop.SerialNumberReadFailed
         LogManagement.logInfo("Serial Number Loop NOK : Max number of retries")
 
         m_bSerialNumber = False

@@ -14,8 +14,8 @@ Friend Module gatewayTest
             Try
                 Dim wmiQueryString As String = "SELECT * FROM Win32_NetworkAdapterConfiguration WHERE IPEnabled = 'True'"
                 LogManagement.logInfo("performing query '{0}'", wmiQueryString)
-                Dim searchProcedure As New ObjectQuery(wmiQueryString)
-                Dim searcher As New ManagementObjectSearcher(searchProcedure)
+                Dim query As New ObjectQuery(wmiQueryString)
+                Dim searcher As New ManagementObjectSearcher(query)
 
                 For Each queryObj As ManagementObject In searcher.Get()
                     Dim ItemCaption As String = queryObj.GetPropertyValue("Caption")
@@ -25,14 +25,14 @@ Friend Module gatewayTest
                     ' 0 and only the first character is dropped.
                     Dim adapterName As String = Mid(ItemCaption, InStr(ItemCaption, "]") + 2)
 
-                    Using gatewayProfile As New LogManagement.CLogBlock("network config '{0}' (adapt name '{1}')", ItemCaption, adapterName)
+                    Using adapterLogBlock As New LogManagement.CLogBlock("network config '{0}' (adapt name '{1}')", ItemCaption, adapterName)
                         'TEST DefaultIPGateway:  (Array:String) (Item List)
                         Dim gatewayItems As Array = queryObj.GetPropertyValue("DefaultIPGateway") 'Array
                         ' DefaultIPGateway is Nothing for an adapter without a gateway, so such
                         ' adapters are skipped.
                         If Not gatewayItems Is Nothing Then
                             For Each item As String In gatewayItems
-                                Using logBlock2 As New LogManagement.CLogBlock("defaultIPGateway '{0}'", item)
+                                Using gatewayLogBlock As New LogManagement.CLogBlock("defaultIPGateway '{0}'", item)
                                     ' VB treats Nothing and "" as equal here, so both null and
                                     ' empty entries are skipped.
                                     If Nothing <> item Then ' <=> Is empty gateway
@@ -40,16 +40,16 @@ Friend Module gatewayTest
                                         ' literal. The surrounding % signs match every adapter
                                         ' whose caption contains the name, so more than one
                                         ' adapter can be checked.
-                                        Dim wmiQueryString2 As String = "Select * from Win32_NetworkAdapter Where Caption like '%" & Replace(Replace(adapterName, "\", "\\"), "'", "\'") & "%'"
-                                        LogManagement.logInfo("performing query '{0}'", wmiQueryString2)
-                                        Dim searchProcedure2 As New ObjectQuery(wmiQueryString2)
-                                        Dim searcher2 As New ManagementObjectSearcher(searchProcedure2)
+                                        Dim adapterQueryString As String = "Select * from Win32_NetworkAdapter Where Caption like '%" & Replace(Replace(adapterName, "\", "\\"), "'", "\'") & "%'"
+                                        LogManagement.logInfo("performing query '{0}'", adapterQueryString)
+                                        Dim adapterQuery As New ObjectQuery(adapterQueryString)
+                                        Dim adapterSearcher As New ManagementObjectSearcher(adapterQuery)
 
-                                        For Each queryObj2 As ManagementObject In searcher2.Get()
+                                        For Each adapterObj As ManagementObject In adapterSearcher.Get()
 
                                             ' Each matched adapter is judged only by its
                                             ' NetConnectionStatus.
-                                            If checkAdapterStatus(queryObj2.GetPropertyValue("NetConnectionStatus")) = True Then
+                                            If checkAdapterStatus(adapterObj.GetPropertyValue("NetConnectionStatus")) Then
                                                 GatewayConfigured = True
                                                 LogManagement.logInfo(s_gatewayResultLog, GatewayConfigured)
                                                 ' Leaving here still disposes every enclosing log
