@@ -112,8 +112,7 @@ Friend Module LogManagement
     End Function
 
     Private Function getTimeStamp() As String
-        Dim txt As String = Today.ToString("dd-MM-yyy") & vbTab & Now.ToString("HH:mm:ss:fff")
-        Return txt
+        Return Today.ToString("dd-MM-yyy") & vbTab & Now.ToString("HH:mm:ss:fff")
     End Function
 
     Private Sub beginLogBlock(ByVal desc As String)

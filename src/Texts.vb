@@ -57,7 +57,7 @@ Module textCodes '#MOD_INFO# [RSR] textCodes
 
             ' check if any in the registry
             Try
-                Using rkClip As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\OBBEMEX SA\CLIP\4.00")
+                Using rkClip As RegistryKey = Registry.LocalMachine.OpenSubKey(s_ClipRegistryKey)
                     ' The value must be a trigram registered in CTextBase, such as "FR". Any other
                     ' value makes setCurrentLanguage return False and leaves no language selected.
                     languageTrigram = rkClip.GetValue("langue").ToString()

@@ -115,7 +115,6 @@ Friend Class FrmHelpDesk
   End Function
 
   Private Sub btnValidateCode_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnValidateCode.Click
-    Dim authenticationCode As String = m_UnlockControl.str
     ' Only a 36-character unlock code is passed on for checking; any other length gets the same
     ' message as an invalid code.
     If 36 = m_UnlockControl.str.Length Then
@@ -183,7 +182,7 @@ Friend Class FrmHelpDesk
           logInfo("'{0}' rows found: assuming success", col.length)
           m_tableConverted = True
           For Each dr As HTMLTableRow In col
-            Dim cells As IHTMLElementCollection = CType(dr.getElementsByTagName("td"), IHTMLElementCollection)
+            Dim cells As IHTMLElementCollection = dr.getElementsByTagName("td")
             ' Remove the last cell before cell 1 so that index 1 still points at the second cell.
             ' Each row keeps its first cell and the ones between the second and the last; with
             ' four cells, cells 0 and 2 remain.

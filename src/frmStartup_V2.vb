@@ -91,8 +91,6 @@ Friend Class frmStartup_V2
     End Sub
 
     Private Sub btnRegisterNow_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnRegisterNow.Click
-        Dim proceed As DialogResult = Windows.Forms.DialogResult.Cancel
-
         ' Without a token, the user either searches for one or is sent to the helpdesk screen.
         ' Registration starts only if a token is found.
         If (False = CertificateDetectLoop.TokenPresent) Then
@@ -268,10 +266,10 @@ Friend Class frmStartup_V2
 
         ' store the language trigrams
         Dim languageIndex As Integer
-        ' The range 1 to 25 is inclusive. Each trigram must be unique, because Dictionary.Add
-        ' throws on a duplicate key.
-        For currentCLIPLanguage As UInteger = 1 To 25
-            Dim langInfo As CTextBase.LanguageInfo = textCodes.getLanguageInfo(CType(currentCLIPLanguage, textCodes.RSRWin_textCode))
+        ' The range LNG_AL to LNG_TR is inclusive. Each trigram must be unique, because
+        ' Dictionary.Add throws on a duplicate key.
+        For currentCLIPLanguage As textCodes.RSRWin_textCode = textCodes.RSRWin_textCode.RSRWin_Text__LNG_AL To textCodes.RSRWin_textCode.RSRWin_Text__LNG_TR
+            Dim langInfo As CTextBase.LanguageInfo = textCodes.getLanguageInfo(currentCLIPLanguage)
 
             m_languageTrigramIndexes.Add(langInfo.m_trigram, languageIndex)
 

@@ -72,7 +72,7 @@ Module globals
         Dim identity As WindowsIdentity = WindowsIdentity.GetCurrent()
         Dim WinPrincipal As New WindowsPrincipal(identity)
 
-        Return WinPrincipal.IsInRole(WindowsBuiltInRole.Administrator) ' Determine whether the user is a member of the Windows Built-In abimistrators group.
+        Return WinPrincipal.IsInRole(WindowsBuiltInRole.Administrator) ' Determine whether the user is a member of the Windows Built-In administrators group.
     End Function
 
 
@@ -146,8 +146,7 @@ Module globals
 
         ' The log gets the default text, while the box shows the translated text.
         LogManagement.logInfo("msgBoxWithLog: '{0}', '{1}'", textCodes.getDefaultText(textCode), details)
-        Dim text As String = textCodes.getText(textCode)
-        Dim msgText As String = text
+        Dim msgText As String = textCodes.getText(textCode)
         ' Null or empty details add no second line.
         If Nothing <> details Then
             msgText &= vbCrLf & details
